@@ -153,18 +153,16 @@ Public Class CLogger
 
         Dim strMessageLevel As System.String = "UNKNOWN"
 
-        ' Labels follow the number rather than the constant names: 8 prints INFO_VERBOSE and
-        ' 16 prints DEBUGGING.
         If (nLevel = 4) Then
             strMessageLevel = "INFORMATIONAL"
         ElseIf (nLevel = 1) Then
             strMessageLevel = "ERROR" & vbTab
         ElseIf (nLevel = 8) Then
-            strMessageLevel = "INFO_VERBOSE"
+            strMessageLevel = "DEBUGGING"
         ElseIf (nLevel = 2) Then
             strMessageLevel = "WARNING" & vbTab
         ElseIf (nLevel = 16) Then
-            strMessageLevel = "DEBUGGING"
+            strMessageLevel = "INFO_VERBOSE"
         End If
 
         GetMessageLevelString = strMessageLevel
