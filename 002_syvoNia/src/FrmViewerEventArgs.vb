@@ -11,7 +11,7 @@ Friend Class FrmViewerEventArgs
    Private evtSuggestedAction As String
 
    Public Sub New(ByVal evtType As evtFrmVwrTypes, ByVal evtMessage As String, ByVal evtSuggestedAction As String)
-       Me.evtMessage = evtMessage
+       Me.evtType = evtType
        Me.evtMessage = evtMessage
        Me.evtSuggestedAction = evtSuggestedAction
    End Sub

@@ -3,7 +3,7 @@ Option Explicit On
 
 Partial Friend Class frmViewer
 
-    Protected Sub Dispose(ByVal disposing As Boolean)
+    Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing Then
             If (Not CrxRpt Is Nothing) Then CrxRpt.Dispose()
             If (Not components Is Nothing) Then components.Dispose()
