@@ -214,8 +214,9 @@ Imports CrystalDecisions.Shared
 
                 strMessage = "ReportRecordSet- record set being cloned"
                 ' The clone lets the caller close or move its own recordset without affecting
-                ' the report. If Value is Nothing or Clone fails, the error is only logged and
-                ' the previously stored recordset is kept.
+                ' the report. A clone that a failed run left open is closed first. If Value is
+                ' Nothing or Clone fails, the error is logged and rethrown.
+                If Not m_reportRecordSet Is Nothing AndAlso m_reportRecordSet.State <> ADODB.ObjectStateEnum.adStateClosed Then m_reportRecordSet.Close()
                 m_reportRecordSet = Value.Clone(LockTypeEnum.adLockReadOnly)
                 If Not (m_Logger Is Nothing) Then
                     m_Logger.Log(Constants.SCH_VERBOSE, strMessage)
@@ -236,6 +237,7 @@ Imports CrystalDecisions.Shared
                     m_Logger.Log(Constants.SCH_ERROR, "error Source = " & exception.Source)
                     m_Logger.Log(Constants.SCH_ERROR, "error Message =" & exception.Message)
                 End If
+                Throw exception
 
             End Try
         End Set
@@ -267,6 +269,7 @@ Imports CrystalDecisions.Shared
           New CrystalDecisions.Shared.DiskFileDestinationOptions
 
         Dim strFileExtension As String
+        Dim strExportFile As String
 
         Dim bPrintJob As Boolean
 
@@ -392,18 +395,18 @@ Imports CrystalDecisions.Shared
                 End If
                 bResult = True
             Else
-                ' The extension is appended to the stored path itself. A second call without
-                ' resetting ExportPath gives names such as "out.pdf.pdf".
-                m_strExportPath = m_strExportPath.Insert(m_strExportPath.Length, strFileExtension)
+                ' The file is ExportPath plus the format's extension; ExportPath itself stays as
+                ' set, so a second call writes the same file.
+                strExportFile = m_strExportPath.Insert(m_strExportPath.Length, strFileExtension)
 
-                crDiskFileDestinationOptions.DiskFileName = m_strExportPath
+                crDiskFileDestinationOptions.DiskFileName = strExportFile
 
                 crExportOptions.ExportDestinationType = CrystalDecisions.Shared.ExportDestinationType.DiskFile
 
                 crExportOptions.DestinationOptions = crDiskFileDestinationOptions
 
                 If Not m_Logger Is Nothing Then
-                    m_Logger.Log(Constants.SCH_INFORMATIONAL, "Exporting " & m_strExportPath & "...")
+                    m_Logger.Log(Constants.SCH_INFORMATIONAL, "Exporting " & strExportFile & "...")
                 End If
 
 
@@ -412,7 +415,7 @@ Imports CrystalDecisions.Shared
 
                 bResult = True
                 If Not m_Logger Is Nothing Then
-                    m_Logger.Log(Constants.SCH_INFORMATIONAL, "Export of " & m_strExportPath & " done.")
+                    m_Logger.Log(Constants.SCH_INFORMATIONAL, "Export of " & strExportFile & " done.")
                 End If
             End If
 
@@ -429,6 +432,7 @@ Imports CrystalDecisions.Shared
             crExcelOptions = Nothing
             crExportOptions = Nothing
 
+            crReportDocument.Close()
             crReportDocument = Nothing
 
         Catch exception As Exception
@@ -440,6 +444,7 @@ Imports CrystalDecisions.Shared
             If ((Not (m_Logger Is Nothing))) Then
                 m_Logger.Log(Constants.SCH_ERROR, Strtemp)
             End If
+            crReportDocument.Close()
 
             ' Every failure is logged and rethrown, so this method returns True or throws and
             ' never returns False.
@@ -488,9 +493,9 @@ Imports CrystalDecisions.Shared
             End If
 
             objFormulaField = crDoc.DataDefinition.FormulaFields.Item("$UserName")
-            ' Wrapped in single quotes to form a Crystal string literal, so "abc" becomes
-            ' 'abc'.
-            objFormulaField.Text = "'" & m_strUserID & "'"
+            ' Wrapped in single quotes to form a string literal, with inner quotes doubled, so
+            ' O'Neil becomes 'O''Neil'.
+            objFormulaField.Text = "'" & Replace(m_strUserID, "'", "''") & "'"
 
         Catch exception As Exception
             If Not m_Logger Is Nothing Then

@@ -190,15 +190,17 @@ Public Class CLogger
                     ' Resetting the counter makes the new file start with the header line.
                     m_nSeqID = 0
                     ' Copy the log file over the old backup file
-                    File.Copy(m_strLogFilePath & "\\" & "MgdReportExporter.log", m_strLogFilePath & "\\" & "MgdReportExporter.bak", True)
+                    File.Copy(m_strLogFileName, Path.ChangeExtension(m_strLogFileName, ".bak"), True)
                     ' Delte the existing log file
-                    File.Delete(m_strLogFilePath & "\\" & "MgdReportExporter.log")
+                    File.Delete(m_strLogFileName)
 
                     'Reopen the output file with prj log file; and write the starting line in the new file
                     If (Init()) Then
                         Me.m_fileLogger.WriteLine(Constants.SCH_OVER_WRT_NOTE)
                         Me.m_fileLogger.Flush()
                     End If
+                    ' The caller's record follows the note and the header in the new file.
+                    Return Log(nLevel, message)
                 Else
 
                     If (m_nSeqID < 0) Then

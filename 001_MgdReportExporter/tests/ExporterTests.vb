@@ -61,8 +61,7 @@ Public Class ExporterTests
 
         Assert.True(exporter.ExportPrintReport())
 
-        Assert.Equal(Path.Combine(m_Folder, "out.pdf"), exporter.ExportPath)
-        Dim lines As String() = File.ReadAllLines(exporter.ExportPath)
+        Dim lines As String() = File.ReadAllLines(Path.Combine(m_Folder, "out.pdf"))
         Assert.Equal({"PortableDocFormat", "Sales Report", "$UserName = 'alice'", "$StartDate = Date(2026,1,1)",
                       "$EndDate = Date(2026,1,31)", "Item" & vbTab & "Amount", "Apples" & vbTab & "3", "Pears" & vbTab & "5"}, lines)
     End Sub
@@ -77,8 +76,7 @@ Public Class ExporterTests
 
         Assert.True(exporter.ExportPrintReport())
 
-        Assert.Equal(Path.Combine(m_Folder, "out" & extension), exporter.ExportPath)
-        Assert.Equal(formatName, File.ReadAllLines(exporter.ExportPath)(0))
+        Assert.Equal(formatName, File.ReadAllLines(Path.Combine(m_Folder, "out" & extension))(0))
     End Sub
 
     <Fact>
@@ -121,6 +119,17 @@ Public Class ExporterTests
         Assert.Contains("ERROR" & vbTab, LogText)
         Assert.Contains("An Error occurred in ExportPrintReport", LogText)
         Assert.False(File.Exists(Path.Combine(m_Folder, "out.pdf")))
+    End Sub
+
+    <Fact>
+    Public Sub RunClosesTheReportSoTheTemplateCanBeReplacedAfterSuccessOrFailure()
+        Assert.True(NewExporter(1).ExportPrintReport())
+        File.WriteAllText(Template, "Sales Report")
+
+        Dim exporter As CMgdReportExporter = NewExporter(1)
+        exporter.ExportPath = Nothing
+        Assert.ThrowsAny(Of Exception)(Function() exporter.ExportPrintReport())
+        File.WriteAllText(Template, "Sales Report")
     End Sub
 
     <Fact>

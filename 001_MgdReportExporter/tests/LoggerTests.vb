@@ -59,17 +59,22 @@ Public Class LoggerTests
         Dim logFile As String = Path.Combine(m_Folder, "MgdReportExporter.log")
         File.WriteAllText(logFile, New String("x"c, 4 * 1024 * 1024))
 
-        Assert.True(m_Logger.Log(1, "dropped by the rollover"))
+        Assert.True(m_Logger.Log(1, "first"))
         Assert.Equal(4 * 1024 * 1024, New FileInfo(Path.Combine(m_Folder, "MgdReportExporter.bak")).Length)
         Assert.Contains("Begins From Here", File.ReadAllText(logFile))
-        Assert.DoesNotContain("dropped", File.ReadAllText(logFile))
 
-        m_Logger.Log(1, "first")
         m_Logger.Log(2, "second")
         Dim lines As String() = LogLines("MgdReportExporter.log")
         Assert.StartsWith("[SeqID]", lines(1))
         Assert.StartsWith("2" & vbTab & "ERROR", lines(2))
         Assert.EndsWith("first" & vbTab, lines(2))
         Assert.StartsWith("3" & vbTab & "WARNING", lines(3))
+
+        ' Without SetLogPath the backup is made beside the file the logger was given.
+        Dim custom As New CLogger(Path.Combine(m_Folder, "custom.log"), 0)
+        File.WriteAllText(Path.Combine(m_Folder, "custom.log"), New String("x"c, 4 * 1024 * 1024))
+        Assert.True(custom.Log(1, "first"))
+        Assert.Equal(4 * 1024 * 1024, New FileInfo(Path.Combine(m_Folder, "custom.bak")).Length)
+        Assert.EndsWith("first" & vbTab, LogLines("custom.log")(2))
     End Sub
 End Class

@@ -131,6 +131,10 @@ disableLoggerError:
        If theMaxSizeLogFiles > 0 Then
            maxSizeLogFiles = theMaxSizeLogFiles
        End If
+       If theClientHostName <> "" Then clientHostName = theClientHostName
+       ' A configured path is used only if it already exists. It is never created.
+       If theLogFilesPath <> "" And Directory.Exists(theLogFilesPath) Then logFilesPath = theLogFilesPath
+       If theLogFilesBaseName <> "" Then logFilesBaseName = theLogFilesBaseName
        If Directory.Exists(logFilesPath) = False Then
            ' A failed create is ignored here. The first write then fails and disables logging.
            On Error Resume Next
@@ -139,10 +143,6 @@ disableLoggerError:
            On Error GoTo 0
        End If
        currentLogFileNum = getLastLogFileNum()
-       If theClientHostName <> "" Then clientHostName = theClientHostName
-       ' A configured path is used only if it already exists. It is never created.
-       If theLogFilesPath <> "" And Directory.Exists(theLogFilesPath) Then logFilesPath = theLogFilesPath
-       If theLogFilesBaseName <> "" Then logFilesBaseName = theLogFilesBaseName
        loggingInit = True
        ' Re-enables logging after an earlier failure disabled it.
        loggingDisable = False

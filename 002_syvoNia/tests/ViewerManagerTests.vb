@@ -168,6 +168,17 @@ Public Class ViewerManagerTests
     End Sub
 
     <Fact>
+    Public Sub RestartedManagerGoesOnWritingTheLastConfiguredLogFile()
+        File.WriteAllText(Path.Combine(m_Folder, "host_viewer0.log"), "")
+        File.WriteAllText(Path.Combine(m_Folder, "host_viewer1.log"), "")
+
+        m_Manager.initManager(ManagerConfig(3))
+
+        Assert.Equal("", LogText(0))
+        Assert.Contains("Logging Init with", LogText(1))
+    End Sub
+
+    <Fact>
     Public Sub FullLogFileMovesOnToTheNextAndRoundsToFileZero()
         m_Manager.initManager(ManagerConfig(3, 2, 300))
         m_Manager.viewReport(Data(), Request())

@@ -1,7 +1,8 @@
 ' Stand-in for the report engine (a renderer is not rebuilt). A template is a plain text file:
 ' the first line a title, each further line the name of one formula field. The report's text is
 ' the title, one "name = text" line per formula field, a line of the data's field names and one
-' line per row; Export writes it to a disk file, PrintToPrinter to standard output.
+' line per row; Export writes it to a disk file, PrintToPrinter to standard output. A loaded
+' template stays open, shared for reading only, until Close or Dispose.
 Imports System.IO
 Imports System.Text
 Imports CrystalDecisions.Shared
@@ -12,6 +13,7 @@ Namespace CrystalReports.Engine
         Private m_Title As String = ""
         Private m_Columns As New List(Of String)
         Private m_Rows As New List(Of String())
+        Private m_File As FileStream
 
         Public ReadOnly Property ReportOptions As New ReportOptions
         Public ReadOnly Property ExportOptions As New ExportOptions
@@ -19,7 +21,8 @@ Namespace CrystalReports.Engine
 
         ' Fails on a missing file, as the engine does.
         Public Sub Load(ByVal filename As String, Optional ByVal openMethod As OpenReportMethod = OpenReportMethod.OpenReportByDefault)
-            Dim lines As String() = File.ReadAllLines(filename)
+            m_File = New FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.Read)
+            Dim lines As String() = New StreamReader(m_File).ReadToEnd().Split({vbCrLf, vbLf}, StringSplitOptions.None)
             m_Title = If(lines.Length > 0, lines(0), "")
             DataDefinition.FormulaFields.Clear()
             For i As Integer = 1 To lines.Length - 1
@@ -65,10 +68,16 @@ Namespace CrystalReports.Engine
             Console.Out.Flush()
         End Sub
 
-        Public Sub Dispose()
+        Public Sub Close()
+            If m_File IsNot Nothing Then m_File.Close()
+            m_File = Nothing
             m_Title = ""
             DataDefinition.FormulaFields.Clear()
             Refresh()
+        End Sub
+
+        Public Sub Dispose()
+            Close()
         End Sub
 
         Friend Function ReportText() As String
