@@ -102,7 +102,7 @@ Imports CrystalDecisions.Shared
 
     Public Property ReportTemplatePath() As String
         Get
-            Return CStr(m_strReportTemplatePath)
+            Return m_strReportTemplatePath
         End Get
         Set(ByVal Value As String)
             m_strReportTemplatePath = Value
@@ -119,7 +119,7 @@ Imports CrystalDecisions.Shared
 
     Public Property ExportPath() As String
         Get
-            Return CStr(m_strExportPath)
+            Return m_strExportPath
         End Get
         Set(ByVal Value As String)
             m_strExportPath = Value
@@ -249,11 +249,7 @@ Imports CrystalDecisions.Shared
 
     Public Function ExportPrintReport() As Boolean Implements IExportPrintReport.ExportPrintReport
         Dim bResult As Boolean
-        Dim Strtemp As String
         Dim strMessage As String
-
-        Dim nDestType As Integer
-        Dim nFormatType As Integer
 
         Dim crExportOptions As CrystalDecisions.Shared.ExportOptions
         Dim crReportDocument As CrystalDecisions.CrystalReports.Engine.ReportDocument
@@ -308,9 +304,7 @@ Imports CrystalDecisions.Shared
                     crPDFOptions = New CrystalDecisions.Shared.PdfRtfWordFormatOptions
                     crPDFOptions.UsePageRange = False
 
-                    nDestType = CrystalDecisions.Shared.ExportFormatType.PortableDocFormat
-
-                    crExportOptions.ExportFormatType = nDestType
+                    crExportOptions.ExportFormatType = CrystalDecisions.Shared.ExportFormatType.PortableDocFormat
 
                     crExportOptions.FormatOptions = crPDFOptions
 
@@ -321,9 +315,7 @@ Imports CrystalDecisions.Shared
                     crPDFOptions = New CrystalDecisions.Shared.PdfRtfWordFormatOptions
                     crPDFOptions.UsePageRange = False
 
-                    nDestType = CrystalDecisions.Shared.ExportFormatType.RichText
-
-                    crExportOptions.ExportFormatType = nDestType
+                    crExportOptions.ExportFormatType = CrystalDecisions.Shared.ExportFormatType.RichText
 
                     crExportOptions.FormatOptions = crPDFOptions
 
@@ -334,9 +326,7 @@ Imports CrystalDecisions.Shared
                     crPDFOptions = New CrystalDecisions.Shared.PdfRtfWordFormatOptions
                     crPDFOptions.UsePageRange = False
 
-                    nDestType = CrystalDecisions.Shared.ExportFormatType.WordForWindows
-
-                    crExportOptions.ExportFormatType = nDestType
+                    crExportOptions.ExportFormatType = CrystalDecisions.Shared.ExportFormatType.WordForWindows
 
                     crExportOptions.FormatOptions = crPDFOptions
 
@@ -348,9 +338,7 @@ Imports CrystalDecisions.Shared
                     crExcelOptions.ExcelTabHasColumnHeadings = False
                     crExcelOptions.ExcelUseConstantColumnWidth = False
 
-                    nDestType = CrystalDecisions.Shared.ExportFormatType.Excel
-
-                    crExportOptions.ExportFormatType = nDestType
+                    crExportOptions.ExportFormatType = CrystalDecisions.Shared.ExportFormatType.Excel
 
                     crExportOptions.FormatOptions = crExcelOptions
 
@@ -361,9 +349,7 @@ Imports CrystalDecisions.Shared
                     crPDFOptions = New CrystalDecisions.Shared.PdfRtfWordFormatOptions
                     crPDFOptions.UsePageRange = False
 
-                    nDestType = CrystalDecisions.Shared.ExportFormatType.PortableDocFormat
-
-                    crExportOptions.ExportFormatType = nDestType
+                    crExportOptions.ExportFormatType = CrystalDecisions.Shared.ExportFormatType.PortableDocFormat
 
                     crExportOptions.FormatOptions = crPDFOptions
 
@@ -436,13 +422,13 @@ Imports CrystalDecisions.Shared
             crReportDocument = Nothing
 
         Catch exception As Exception
-            Strtemp = "An Error occurred in ExportPrintReport:" & exception.Source & vbCrLf
-            Strtemp = Strtemp & " " & exception.Message & vbCrLf
-            Strtemp = Strtemp & m_strReportTemplatePath
+            strMessage = "An Error occurred in ExportPrintReport:" & exception.Source & vbCrLf
+            strMessage = strMessage & " " & exception.Message & vbCrLf
+            strMessage = strMessage & m_strReportTemplatePath
 
 
             If ((Not (m_Logger Is Nothing))) Then
-                m_Logger.Log(Constants.SCH_ERROR, Strtemp)
+                m_Logger.Log(Constants.SCH_ERROR, strMessage)
             End If
             crReportDocument.Close()
 
