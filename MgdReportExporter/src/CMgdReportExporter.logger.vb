@@ -10,7 +10,7 @@ Public Class CLogger
     Private m_strLogFileName As String
     Private m_strLogFilePath As String
     Private m_nLogLevel As Integer
-    Private tempFileStream As System.IO.FileStream
+    Private m_logFileStream As System.IO.FileStream
     Private m_fileLogger As System.IO.StreamWriter
     ''' <summary>
     ''' Shared by all CLogger instances in the process, so record numbers continue across
@@ -69,25 +69,25 @@ Public Class CLogger
     Public Function Init() As Boolean
         Try
 
-            If ((tempFileStream Is Nothing) = True) Then
+            If ((m_logFileStream Is Nothing) = True) Then
                 ' Append keeps earlier entries. FileShare.ReadWrite lets other processes read
                 ' or write the file while it is open.
-                tempFileStream = System.IO.File.Open(m_strLogFileName, System.IO.FileMode.Append, _
+                m_logFileStream = System.IO.File.Open(m_strLogFileName, System.IO.FileMode.Append, _
                    System.IO.FileAccess.Write, System.IO.FileShare.ReadWrite)
             End If
 
             ' Simply return false if log file could not be created
             If m_fileLogger Is Nothing Then
-                m_fileLogger = New System.IO.StreamWriter(tempFileStream)
+                m_fileLogger = New System.IO.StreamWriter(m_logFileStream)
             End If
 
             Return True
 
         Catch exception As Exception
-            If Not (Me.tempFileStream Is Nothing) Then
-                Me.tempFileStream.Close()
+            If Not (Me.m_logFileStream Is Nothing) Then
+                Me.m_logFileStream.Close()
 
-                Me.tempFileStream = Nothing
+                Me.m_logFileStream = Nothing
             End If
 
             If Not (Me.m_fileLogger Is Nothing) Then
@@ -109,9 +109,9 @@ Public Class CLogger
                 Me.m_fileLogger = Nothing
             End If
 
-            If (Me.tempFileStream Is Nothing) = False Then
-                Me.tempFileStream.Close()
-                Me.tempFileStream = Nothing
+            If (Me.m_logFileStream Is Nothing) = False Then
+                Me.m_logFileStream.Close()
+                Me.m_logFileStream = Nothing
             End If
 
             Return True
@@ -153,15 +153,15 @@ Public Class CLogger
 
         Dim strMessageLevel As System.String = "UNKNOWN"
 
-        If (nLevel = 4) Then
+        If (nLevel = Constants.SCH_INFORMATIONAL) Then
             strMessageLevel = "INFORMATIONAL"
-        ElseIf (nLevel = 1) Then
+        ElseIf (nLevel = Constants.SCH_ERROR) Then
             strMessageLevel = "ERROR" & vbTab
-        ElseIf (nLevel = 8) Then
+        ElseIf (nLevel = Constants.SCH_DEBUGGING) Then
             strMessageLevel = "DEBUGGING"
-        ElseIf (nLevel = 2) Then
+        ElseIf (nLevel = Constants.SCH_WARNING) Then
             strMessageLevel = "WARNING" & vbTab
-        ElseIf (nLevel = 16) Then
+        ElseIf (nLevel = Constants.SCH_VERBOSE) Then
             strMessageLevel = "INFO_VERBOSE"
         End If
 
@@ -183,7 +183,7 @@ Public Class CLogger
 
                 ' Size is checked before writing. A file at or above 4 MB is copied over the
                 ' .bak file, deleted and reopened with the rollover note.
-                If (Me.tempFileStream.Length >= Constants.SCH_LOG_FILE_SIZE) Then
+                If (Me.m_logFileStream.Length >= Constants.SCH_LOG_FILE_SIZE) Then
 
                     ' Deinit the stream/writer to close the file
                     DeInit()
