@@ -23,9 +23,7 @@ Friend Class HrcViewerConfigFactory
            confDoc.LoadXml(xmlDocStr)
            Dim reader As XmlNodeReader
            reader = New XmlNodeReader(confDoc)
-           Dim theData As ViewerManagerConfig
-           theData = CType(serializer.Deserialize(reader), ViewerManagerConfig)
-           Return theData
+           Return CType(serializer.Deserialize(reader), ViewerManagerConfig)
        Catch e As Exception
            logWriter.logError("XML Load Exception: " & e.ToString())
            Return Nothing
@@ -45,9 +43,7 @@ Friend Class HrcViewerConfigFactory
            confDoc.LoadXml(xmlDocStr)
            Dim reader As XmlNodeReader
            reader = New XmlNodeReader(confDoc)
-           Dim theData As ViewerReqeustConfig
-           theData = CType(serializer.Deserialize(reader), ViewerReqeustConfig)
-           Return theData
+           Return CType(serializer.Deserialize(reader), ViewerReqeustConfig)
        Catch e As Exception
            logWriter.logError("XML Load Exception:  " & e.ToString())
            Return Nothing

@@ -31,7 +31,7 @@ Public Class Logger
    ''' <summary>
    ''' 100 * 1024 = 102400 bytes per file.
    ''' </summary>
-   Private Const defaultMaxSizeLogFiles As Long = 100 * 1024 'bytes
+   Private Const defaultMaxSizeLogFiles As Long = 100 * BytesPerKBytes 'bytes
 
    Private Const BytesPerKBytes As Integer = 1024
    Private logLevel As logLevels = defaultLogLevel

@@ -32,7 +32,7 @@ Partial Friend Class frmViewer
     Public Sub New(ByVal viewerConfig As ViewerManagerConfig)
 
         ' Set before InitializeComponent so the form's resources are loaded for this UI culture.
-        setUICulture(viewerConfig.Locale.lcid)
+        SetUICulture(viewerConfig.Locale.lcid)
         Me.vwrHelpfile = viewerConfig.Help.helpRootDir & "\" & viewerConfig.Help.helpViewerMainFilename
 
         InitializeComponent()
@@ -74,7 +74,6 @@ Partial Friend Class frmViewer
 
         Dim i As Integer
         Dim enabled As Boolean = True
-        Dim v As String = ""
 
         ' A missing template is only logged, and the viewer stays empty.
         If File.Exists(strFileName) Then
